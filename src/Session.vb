@@ -576,13 +576,16 @@ LoopQuery:
         ' With pooling off, closing a connection drops the physical link, so a reconnect never
         ' reuses a broken pooled one. Encrypt with TrustServerCertificate off means the server
         ' certificate must validate.
-        Return New SqlConnectionStringBuilder With
+        Dim builder = New SqlConnectionStringBuilder With
         {.DataSource = server, .UserID = uin, .Password = pass, .InitialCatalog = db,
-         .ConnectTimeout = 10, .NetworkLibrary = NetworkLibrary, .Pooling = False, .CurrentLanguage = "Russian",
+         .ConnectTimeout = 10, .Pooling = False, .CurrentLanguage = "Russian",
          .Encrypt = True, .TrustServerCertificate = False, .PacketSize = 8192, .ConnectRetryCount = 15, .ConnectRetryInterval = 5,
          .ApplicationName = If(String.IsNullOrEmpty(Me.ApplicationEx),
                $"{System.Windows.Forms.Application.ProductName}, {System.Windows.Forms.Application.ProductVersion}, {System.Windows.Forms.Application.CompanyName}",
-               Me.ApplicationEx)}.ConnectionString
+               Me.ApplicationEx)}
+        ' Mono's SqlClient has no NetworkLibrary (setting it throws); elsewhere it is set as before.
+        If Type.GetType("Mono.Runtime") Is Nothing Then builder.NetworkLibrary = NetworkLibrary
+        Return builder.ConnectionString
     End Function
 
     Public Overloads Function Login(ByVal server As String, ByVal uin As String, ByVal pass As String, ByVal db As String) As Boolean

@@ -1,0 +1,37 @@
+#!/usr/bin/env bash
+# ./build.sh setup | build | test | sqlserver | gateway | example
+# setup installs what a fresh Debian machine lacks; test builds everything and runs the tests.
+set -euo pipefail
+cd "$(dirname "$0")"
+export DOTNET_CLI_UI_LANGUAGE=en DOTNET_NOLOGO=1 DOTNET_CLI_TELEMETRY_OPTOUT=1
+export LANG=ru_RU.WINDOWS-1251 MONO_IOMAP=all
+
+setup() {
+  local need=""
+  command -v mono >/dev/null || need="$need mono-complete"
+  command -v xvfb-run >/dev/null || need="$need xvfb xauth"
+  command -v localedef >/dev/null || need="$need locales"
+  if [ -n "$need" ]; then
+    apt-get update -qq
+    DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need libsqlite3-0 >/dev/null
+  fi
+  # Mono takes Encoding.Default from the locale's code set, and knows CP1251 only as WINDOWS-1251.
+  if ! locale -a 2>/dev/null | grep -qi '^ru_RU.windows1251$'; then
+    local t; t=$(mktemp -d)
+    zcat /usr/share/i18n/charmaps/CP1251.gz | sed 's/^<code_set_name>.*/<code_set_name> WINDOWS-1251/' > "$t/WINDOWS-1251"
+    localedef -i ru_RU -f "$t/WINDOWS-1251" ru_RU.WINDOWS-1251 || true
+  fi
+}
+
+build() {
+  dotnet build tests/tests.vbproj -v q -nologo
+}
+
+case "${1:-test}" in
+  setup) setup ;;
+  build) setup; build ;;
+  test)
+    setup; build
+    xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests/tests.vbproj --no-build -v q --logger "console;verbosity=normal" ;;
+  *) echo "usage: $0 setup|build|test" >&2; exit 2 ;;
+esac
