@@ -5,6 +5,7 @@ set -euo pipefail
 cd "$(dirname "$0")"
 export DOTNET_CLI_UI_LANGUAGE=en DOTNET_NOLOGO=1 DOTNET_CLI_TELEMETRY_OPTOUT=1
 export LANG=ru_RU.WINDOWS-1251 MONO_IOMAP=all
+export CERTS="$HOME/.soldaro-standin" SQLSTANDIN_PFX="$HOME/.soldaro-standin/server.pfx"
 
 setup() {
   local need=""
@@ -20,6 +21,16 @@ setup() {
     local t; t=$(mktemp -d)
     zcat /usr/share/i18n/charmaps/CP1251.gz | sed 's/^<code_set_name>.*/<code_set_name> WINDOWS-1251/' > "$t/WINDOWS-1251"
     localedef -i ru_RU -f "$t/WINDOWS-1251" ru_RU.WINDOWS-1251 || true
+  fi
+  # The SQL Server stand-in's certificate (CN and SAN localhost, 127.0.0.1), trusted by Mono, so that
+  # Encrypt=True with TrustServerCertificate=False validates as against a real server.
+  if [ ! -f "$CERTS/server.pfx" ]; then
+    mkdir -p "$CERTS"
+    openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=localhost" \
+      -addext "subjectAltName=DNS:localhost,IP:127.0.0.1" -keyout "$CERTS/key.pem" -out "$CERTS/cert.pem" 2>/dev/null
+    openssl pkcs12 -export -keypbe PBE-SHA1-3DES -certpbe PBE-SHA1-3DES -macalg sha1 -passout pass: \
+      -inkey "$CERTS/key.pem" -in "$CERTS/cert.pem" -out "$CERTS/server.pfx"
+    cert-sync --quiet --user "$CERTS/cert.pem" >/dev/null
   fi
 }
 
