@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# ./build.sh setup | build | test | sqlserver | gateway | example
+# ./build.sh setup | build | test | sqlserver | demo [/debug]
 # setup installs what a fresh Debian machine lacks; test builds everything and runs the tests.
 set -euo pipefail
 cd "$(dirname "$0")"
@@ -36,6 +36,13 @@ setup() {
 
 build() {
   dotnet build tests/tests.vbproj -v q -nologo
+  dotnet build example/example.vbproj -v q -nologo
+}
+
+# The SQL Server stand-in on localhost,14330 (login sa, password Secret1!) with a ready "tasks" database.
+sqlserver() {
+  exec mono stubs/SqlServer/bin/Debug/net48/SqlServerStandIn.exe 14330 "$CERTS/data" sa 'Secret1!' "$SQLSTANDIN_PFX" \
+    "tasks=src/Sql/tasks.sql,stubs/SqlServer/demo.sql"
 }
 
 case "${1:-test}" in
@@ -44,5 +51,12 @@ case "${1:-test}" in
   test)
     setup; build
     xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests/tests.vbproj --no-build -v q --logger "console;verbosity=normal" ;;
-  *) echo "usage: $0 setup|build|test" >&2; exit 2 ;;
+  sqlserver) sqlserver ;;
+  demo)
+    setup; build
+    sqlserver & server=$!
+    trap 'kill $server' EXIT
+    sleep 2
+    mono example/bin/Debug/net48/soldaro.example.exe "${@:2}" ;;
+  *) echo "usage: $0 setup|build|test|sqlserver|demo [/debug]" >&2; exit 2 ;;
 esac

@@ -434,6 +434,8 @@ LoopQurey:
         reader.Invoke(e)
         If e.Reader IsNot Nothing Then
             If Not e.Reader.IsClosed Then e.Reader.Close()
+        Else
+            Unlock()
         End If
 
     End Sub

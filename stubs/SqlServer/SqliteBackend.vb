@@ -86,6 +86,8 @@ Friend Class SqliteBackend
         sql = Rx("\bbegin\s+tran(saction)?\b").Replace(sql, "BEGIN TRANSACTION")
         sql = Rx("\b(commit|rollback)\s+tran(saction)?\b").Replace(sql, "$1")
         sql = Rx("(?<![\w'])N'").Replace(sql, "'")
+        ' T-SQL needs no semicolons between statements; SQLite does.
+        sql = Rx("(\r?\n\s*)(?=(insert|update|delete|select|create|drop|alter|begin|commit|rollback)\b)").Replace(sql, ";$1")
         If sql.Trim.Trim(";"c) = "" OrElse Cancelled Then Exit Sub
         If sql.IndexOf("sys.databases", StringComparison.OrdinalIgnoreCase) >= 0 Then
             Run("DELETE FROM sys.databases")
