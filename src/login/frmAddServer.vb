@@ -121,6 +121,16 @@ Public Class frmAddServer
     End Sub
 
     Private Sub ShowDatabases()
+        ' The databases of the typed server, read with the typed user and password.
+        cmbDatabases.Items.Clear()
+        Dim s As New Session(c_Session.FailScope)
+        If Not s.Login(cmbServers.Text, txtUser.Text, txtPass.Text, "master") Then Exit Sub
+        s.ExecuteReader("select name from sys.databases order by name", Sub(e)
+                                                                            While e.Read
+                                                                                cmbDatabases.Items.Add(e("name"))
+                                                                            End While
+                                                                        End Sub)
+        s.Close()
     End Sub
 
     Private Sub cmbDatabases_DropDown(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbDatabases.DropDown
