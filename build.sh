@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# ./build.sh setup | build | test | sqlserver | demo [/debug]
+# ./build.sh setup | build | test | sqlserver | gateway | demo [/debug]
 # setup installs what a fresh Debian machine lacks; test builds everything and runs the tests.
 set -euo pipefail
 cd "$(dirname "$0")"
@@ -50,13 +50,14 @@ case "${1:-test}" in
   build) setup; build ;;
   test)
     setup; build
-    xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests/tests.vbproj --no-build -v q --logger "console;verbosity=normal" ;;
+    http_proxy=http://127.0.0.1:18080 xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests/tests.vbproj --no-build -v q --logger "console;verbosity=normal" ;;
   sqlserver) sqlserver ;;
+  gateway) exec mono stubs/Gateway/bin/Debug/net48/GatewayStandIn.exe 18080 stubs/Gateway ;;
   demo)
     setup; build
     sqlserver & server=$!
     trap 'kill $server' EXIT
     sleep 2
     mono example/bin/Debug/net48/soldaro.example.exe "${@:2}" ;;
-  *) echo "usage: $0 setup|build|test|sqlserver|demo [/debug]" >&2; exit 2 ;;
+  *) echo "usage: $0 setup|build|test|sqlserver|gateway|demo [/debug]" >&2; exit 2 ;;
 esac
