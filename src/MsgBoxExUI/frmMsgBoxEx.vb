@@ -25,8 +25,8 @@ Public Class frmMsgBoxEx
 
     Public Sub Clicked(ByVal id As Integer)
         selID = id
-        Me.DialogResult = Windows.Forms.DialogResult.OK
         c_CanClose = True
+        Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
     ''' <summary>
