@@ -121,4 +121,22 @@ Public Class SessionTests
         Assert.Equal(1, s.Execute("update goods set price = price where id = 1"))
         s.Close()
     End Sub
+
+    <Fact>
+    Public Sub DebugLogListsQueriesAndErrors()
+        Dim s = c_sql.NewSession()
+        s.IsDebug = True
+        Using log As New frmSessionLog
+            log.SetSession(s)
+            s.ExecuteScalar("select count(*) from goods")
+            s.Execute("update nosuchtable set a = 1")
+            Dim items = UiDriver.Find(Of ListView)(log, "lstLog").Items
+            Assert.Equal(3, items.Count)
+            Assert.Equal("select count(*) from goods", items(0).SubItems(1).Text)
+            Assert.Equal(Color.Navy, items(1).ForeColor)
+            Assert.Equal(Color.Red, items(2).ForeColor)
+            Assert.Contains("nosuchtable", items(2).SubItems(1).Text)
+        End Using
+        s.Close()
+    End Sub
 End Class
