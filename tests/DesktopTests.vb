@@ -88,4 +88,24 @@ Public Class DesktopTests
         Assert.True(ui.Done)
         Assert.Equal({"Прямой вызов"}, shown)
     End Sub
+
+    <Fact>
+    Public Sub ExceptionInAFormHandlerOpensTheErrorWindow()
+        Dim debugger As New classDebugger
+        Dim shown As New List(Of String)
+        Dim thrown = False
+        Using host As New Form
+            Dim ui = New UiDriver().When(Of frmDebug)(Sub(f)
+                                                           shown.Add(DebugText(f))
+                                                           host.Close()
+                                                       End Sub)
+            AddHandler host.Paint, Sub()
+                                       If thrown Then Exit Sub
+                                       thrown = True
+                                       Throw New InvalidOperationException("Ошибка в обработчике")
+                                   End Sub
+            host.ShowDialog()
+        End Using
+        Assert.Equal({"Ошибка в обработчике"}, shown)
+    End Sub
 End Class
