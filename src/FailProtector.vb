@@ -111,7 +111,7 @@ Public Class FailProtector
 
     Public Shared Function CheckInternet() As Boolean
         Dim pinger As New System.Net.NetworkInformation.Ping
-        Return pinger.Send("8.8.8.8").Status = System.Net.NetworkInformation.IPStatus.Success
+        Return pinger.Send(My.Settings.CheckInternetAddress).Status = System.Net.NetworkInformation.IPStatus.Success
     End Function
 
     Public Property Servers As New List(Of Server)

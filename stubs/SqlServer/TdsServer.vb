@@ -198,13 +198,13 @@ Friend Class TdsConnection
             Dim reader As New Thread(AddressOf ReadRequests) With {.IsBackground = True}
             reader.Start()
             For Each req In c_requests.GetConsumingEnumerable()
-                If c_server.Frozen Then Continue For
+                If c_server.Frozen Then Hang()
                 If req.Key = &H6 Then
                     If Interlocked.Exchange(c_attention, 0) > 0 Then Send(Tds.Done(&H20, 0, 0))
                     Continue For
                 End If
                 Dim tokens = Execute(req.Key, req.Value)
-                If c_server.Frozen Then Continue For
+                If c_server.Frozen Then Hang()
                 If Interlocked.Exchange(c_attention, 0) > 0 Then tokens = Tds.Done(&H20, 0, 0)
                 Send(tokens)
             Next
@@ -214,6 +214,20 @@ Friend Class TdsConnection
             If c_backend IsNot Nothing Then c_backend.Dispose()
             Close()
         End Try
+    End Sub
+
+    ''' <summary>
+    ''' A frozen server answers nothing more: it only sends empty INFO messages in packets that never
+    ''' end the reply. Mono's client fails its TLS read outright on a socket timeout, so it is kept
+    ''' reading until its own command timeout (-2) passes, as a client does against a server that hangs.
+    ''' </summary>
+    Private Sub Hang()
+        Dim info = Tds.Error(0, 0, "")
+        info(0) = &HAB
+        Dim packet = Tds.Concat(New Byte() {4, 0, 0, CByte(8 + info.Length), 0, 0, 1, 0}, info)
+        Do
+            c_stream.Write(packet, 0, packet.Length)
+        Loop
     End Sub
 
     Private Sub ReadRequests()
