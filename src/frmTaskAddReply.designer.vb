@@ -37,6 +37,9 @@ Partial Class frmTaskAddReply
         Me.cellColumnManagerRow1Column12 = New Xceed.Grid.ColumnManagerCell()
         Me.cellColumnManagerRow1Column13 = New Xceed.Grid.ColumnManagerCell()
         Me.wrkLogin = New System.ComponentModel.BackgroundWorker()
+        Me.grdTasks = New Xceed.Grid.GridControl()
+        Me.btnOK = New System.Windows.Forms.Button()
+        Me.btnCancel = New System.Windows.Forms.Button()
         CType(Me.dataRowTemplate1, System.ComponentModel.ISupportInitialize).BeginInit()
         CType(Me.ColumnManagerRow1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.SuspendLayout()
@@ -118,11 +121,47 @@ Partial Class frmTaskAddReply
         'wrkLogin
         '
         '
+        'grdTasks
+        '
+        Me.grdTasks.Columns.Add(Me.tskID)
+        Me.grdTasks.Columns.Add(Me.tskSubject)
+        Me.grdTasks.Columns.Add(Me.tskAuthor)
+        Me.grdTasks.Columns.Add(Me.tskWorker)
+        Me.grdTasks.DataRowTemplate = Me.dataRowTemplate1
+        Me.grdTasks.FixedHeaderRows.Add(Me.ColumnManagerRow1)
+        Me.grdTasks.Location = New System.Drawing.Point(12, 12)
+        Me.grdTasks.Name = "grdTasks"
+        Me.grdTasks.Size = New System.Drawing.Size(537, 395)
+        Me.grdTasks.TabIndex = 0
+        '
+        'btnOK
+        '
+        Me.btnOK.Location = New System.Drawing.Point(393, 419)
+        Me.btnOK.Name = "btnOK"
+        Me.btnOK.Size = New System.Drawing.Size(75, 23)
+        Me.btnOK.TabIndex = 1
+        Me.btnOK.Text = "OK"
+        Me.btnOK.UseVisualStyleBackColor = True
+        '
+        'btnCancel
+        '
+        Me.btnCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
+        Me.btnCancel.Location = New System.Drawing.Point(474, 419)
+        Me.btnCancel.Name = "btnCancel"
+        Me.btnCancel.Size = New System.Drawing.Size(75, 23)
+        Me.btnCancel.TabIndex = 2
+        Me.btnCancel.Text = "Отмена"
+        Me.btnCancel.UseVisualStyleBackColor = True
+        '
         'frmTaskAddReply
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.CancelButton = Me.btnCancel
         Me.ClientSize = New System.Drawing.Size(561, 454)
+        Me.Controls.Add(Me.btnCancel)
+        Me.Controls.Add(Me.btnOK)
+        Me.Controls.Add(Me.grdTasks)
         Me.ControlBox = False
         Me.Font = New System.Drawing.Font("Tahoma", 8.25!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(204, Byte))
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
@@ -152,4 +191,7 @@ Partial Class frmTaskAddReply
     Friend WithEvents tskWorker As Xceed.Grid.Column
     Friend WithEvents celldataRowTemplate1Column13 As Xceed.Grid.DataCell
     Friend WithEvents cellColumnManagerRow1Column13 As Xceed.Grid.ColumnManagerCell
+    Friend WithEvents grdTasks As Xceed.Grid.GridControl
+    Friend WithEvents btnOK As System.Windows.Forms.Button
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
 End Class

@@ -247,8 +247,8 @@ Friend Class TdsConnection
     End Sub
 
     Private Shared Function PreloginResponse() As Byte()
-        ' VERSION 15.0.2000, ENCRYPTION on, INSTOPT, MARS off.
-        Dim data As Byte()() = {New Byte() {15, 0, 7, &HD0, 0, 0}, New Byte() {1}, New Byte() {0}, New Byte() {0}}
+        ' VERSION 15.0.2000, ENCRYPTION required (a client that asks for none encrypts all too), INSTOPT, MARS off.
+        Dim data As Byte()() = {New Byte() {15, 0, 7, &HD0, 0, 0}, New Byte() {3}, New Byte() {0}, New Byte() {0}}
         Dim ids As Byte() = {0, 1, 2, 4}
         Dim ms As New MemoryStream
         Dim offset = ids.Length * 5 + 1
