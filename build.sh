@@ -1,5 +1,5 @@
 #!/usr/bin/env bash
-# ./build.sh setup | build | test | sqlserver | gateway | demo [/debug]
+# ./build.sh setup | build | test | sqlserver | gateway | smtp | demo [/debug]
 # setup installs what a fresh Debian machine lacks; test builds everything and runs the tests.
 set -euo pipefail
 cd "$(dirname "$0")"
@@ -12,6 +12,7 @@ setup() {
   command -v mono >/dev/null || need="$need mono-complete"
   command -v xvfb-run >/dev/null || need="$need xvfb xauth"
   command -v localedef >/dev/null || need="$need locales"
+  /usr/bin/python3 -c "import aiosmtpd" 2>/dev/null || need="$need python3-aiosmtpd"
   if [ -n "$need" ]; then
     apt-get update -qq
     DEBIAN_FRONTEND=noninteractive apt-get install -y -qq $need libsqlite3-0 >/dev/null
@@ -45,6 +46,12 @@ sqlserver() {
     "tasks=src/Sql/tasks.sql,stubs/SqlServer/demo.sql"
 }
 
+# A real SMTP server (Debian's python3-aiosmtpd) on 127.0.0.1:2525; each message it receives is a
+# file in $CERTS/mail/new.
+smtp() {
+  exec /usr/bin/python3 -m aiosmtpd -n -l 127.0.0.1:2525 -c aiosmtpd.handlers.Mailbox "$CERTS/mail"
+}
+
 case "${1:-test}" in
   setup) setup ;;
   build) setup; build ;;
@@ -53,11 +60,13 @@ case "${1:-test}" in
     http_proxy=http://127.0.0.1:18080 xvfb-run -a -s "-screen 0 1280x1024x24" dotnet test tests/tests.vbproj --no-build -v q --logger "console;verbosity=normal" ;;
   sqlserver) sqlserver ;;
   gateway) exec mono stubs/Gateway/bin/Debug/net48/GatewayStandIn.exe 18080 stubs/Gateway ;;
+  smtp) smtp ;;
   demo)
     setup; build
     sqlserver & server=$!
-    trap 'kill $server' EXIT
+    smtp & mail=$!
+    trap 'kill $server $mail' EXIT
     sleep 2
     mono example/bin/Debug/net48/soldaro.example.exe "${@:2}" ;;
-  *) echo "usage: $0 setup|build|test|sqlserver|gateway|demo [/debug]" >&2; exit 2 ;;
+  *) echo "usage: $0 setup|build|test|sqlserver|gateway|smtp|demo [/debug]" >&2; exit 2 ;;
 esac

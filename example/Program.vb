@@ -1,6 +1,7 @@
 ''' <summary>
 ''' The host's part, no more: the error handler, a session signed in through the profile dialog,
-''' and one query's result. Started with /debug it shows the session's log window.
+''' one query's result, and a report to open and mail through the SMTP server of build.sh.
+''' Started with /debug it shows the session's log window.
 ''' </summary>
 Module Program
     <STAThread>
@@ -15,7 +16,16 @@ Module Program
         Loop
         If Not session.Login() Then Exit Sub
         Dim tasks = session.ExecuteScalar("select count(*) from sys.databases")
-        MsgBoxEx("Подключено: " & session.CurrentLogin.Server, "Баз данных на сервере: " & tasks, Nothing, "", "Закрыть")
+        If MsgBoxEx("Подключено: " & session.CurrentLogin.Server, "Баз данных на сервере: " & tasks, Nothing, "", "Закрыть", "Открыть отчёт") = 2 Then
+            Dim sender As New System.Xml.XmlDocument
+            sender.LoadXml("<sender><smtp>127.0.0.1</smtp><smtpport>2525</smtpport><smtpssl>false</smtpssl><name>Демо</name>" &
+                           "<address>demo@example.test</address><sign>Пример подписи</sign></sender>")
+            MailSettings.DefaultSenders.Add(New MailSettings(sender.DocumentElement))
+            Dim params As New ParamCollection
+            params.Add("Баз данных", tasks)
+            Dim report = Reporting.frmReport.OpenReport(session, ".\report.rpt", params)
+            If report IsNot Nothing Then Application.Run(report)
+        End If
         session.Close()
     End Sub
 End Module

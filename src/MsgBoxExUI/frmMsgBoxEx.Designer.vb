@@ -51,6 +51,7 @@ Partial Class frmMsgBoxEx
         Me.vars.Name = "vars"
         Me.vars.Size = New System.Drawing.Size(442, 20)
         Me.vars.TabIndex = 3
+        Me.vars.WrapContents = False
         '
         'Label1
         '

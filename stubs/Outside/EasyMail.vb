@@ -54,8 +54,9 @@ Namespace Quiksoft.EasyMail.SMIME
     Public Class CertificateStore
         Private ReadOnly c_store As X509Store
 
+        ''' <summary>Windows store names ignore case; Mono's are folders, and the personal one is "My".</summary>
         Public Sub New(ByVal name As String, ByVal type As StoreType, ByVal location As StoreLocations)
-            c_store = New X509Store(name, If(location = StoreLocations.CurrentUser, StoreLocation.CurrentUser, StoreLocation.LocalMachine))
+            c_store = New X509Store(If(String.Equals(name, "My", StringComparison.OrdinalIgnoreCase), "My", name), If(location = StoreLocations.CurrentUser, StoreLocation.CurrentUser, StoreLocation.LocalMachine))
         End Sub
 
         ''' <summary>A certificate with a private key whose e-mail or subject names the address, or Nothing.</summary>
@@ -172,7 +173,7 @@ Namespace Quiksoft.EasyMail.SMTP
                 Dim inner = MimeEntity(m)
                 m.Body = Nothing
                 m.Attachments.Clear()
-                Dim view As New AlternateView(New MemoryStream(encoder.Sign(inner)), "application/pkcs7-mime; smime-type=signed-data; name=smime.p7m")
+                Dim view As New AlternateView(New MemoryStream(encoder.Sign(inner)), New Net.Mime.ContentType("application/pkcs7-mime; smime-type=signed-data; name=smime.p7m"))
                 view.TransferEncoding = Net.Mime.TransferEncoding.Base64
                 m.AlternateViews.Add(view)
             End If
