@@ -51,6 +51,8 @@ Public Class TdsServer
     End Sub
 
     Public Sub Start()
+        ' Mono's TLS streams wait on pool threads: connections that hang must not starve the others.
+        ThreadPool.SetMinThreads(64, 64)
         c_listener.Start()
         Dim t As New Thread(Sub()
                                 Do
@@ -225,8 +227,10 @@ Friend Class TdsConnection
         Dim info = Tds.Error(0, 0, "")
         info(0) = &HAB
         Dim packet = Tds.Concat(New Byte() {4, 0, 0, CByte(8 + info.Length), 0, 0, 1, 0}, info)
+        ' Written a hundred at a time, so that the client always has one waiting and the writes stay few.
+        Dim packets = Tds.Concat(Enumerable.Repeat(packet, 100).ToArray)
         Do
-            c_stream.Write(packet, 0, packet.Length)
+            c_stream.Write(packets, 0, packets.Length)
         Loop
     End Sub
 
