@@ -57,7 +57,7 @@ Public Class FailOverTests
             Dim addressA = a.Address
             a.Server.Freeze()
             Dim ok = True
-            s.ExecuteReader("select name from goods", Sub(e) ok = e.IsOk, 1)
+            s.ExecuteReader("select name from goods", Sub(e) ok = e.IsOk, 2)
             Assert.False(ok)
             Assert.Equal(-2, DirectCast(s.LastException, SqlClient.SqlException).Number)
             Assert.Equal(addressA, s.CurrentLogin.Server)
