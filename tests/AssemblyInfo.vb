@@ -12,3 +12,13 @@ Public Module LibrarySettings
         settings(name) = value
     End Sub
 End Module
+
+Public Module Loopback
+    ''' <summary>A port of 127.0.0.1 that nothing listens on.</summary>
+    Public Function FreePort() As Integer
+        Dim l As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
+        l.Start()
+        FreePort = CType(l.LocalEndpoint, Net.IPEndPoint).Port
+        l.Stop()
+    End Function
+End Module

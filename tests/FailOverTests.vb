@@ -10,14 +10,6 @@ Public Class FailOverTests
         Return sv
     End Function
 
-    ''' <summary>A port of 127.0.0.1 that nothing listens on.</summary>
-    Private Shared Function FreePort() As Integer
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        FreePort = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
-    End Function
-
     Private Shared Function Listen(ByVal port As Integer) As TcpListener
         Dim l As New TcpListener(IPAddress.Loopback, port)
         l.Start()

@@ -1,4 +1,3 @@
-Imports System.Net
 Imports System.Net.Sockets
 
 ''' <summary>
@@ -12,10 +11,7 @@ Public Class LocalSmtp
     Private ReadOnly c_process As Process
 
     Public Sub New()
-        Dim l As New TcpListener(IPAddress.Loopback, 0)
-        l.Start()
-        Port = CType(l.LocalEndpoint, IPEndPoint).Port
-        l.Stop()
+        Port = Loopback.FreePort()
         c_process = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m aiosmtpd -n -l 127.0.0.1:" & Port & " -c aiosmtpd.handlers.Mailbox " & Folder) With {.UseShellExecute = False})
         For i = 1 To 100
             Try
