@@ -539,8 +539,9 @@ LoopQuery:
                                                                      End If
                                                                  End Sub
 
-        ' The log window runs on its own background thread, so ShowDialog does not block the
-        ' constructor. The /nosessiondebug switch turns it off.
+        ' The log window runs on its own background thread with its own message loop, so it does
+        ' not block the constructor; it is not modal, since Mono's ShowDialog would disable the
+        ' program's windows of every thread. The /nosessiondebug switch turns it off.
         If IsDebug And InStr(Command, "/nosessiondebug", CompareMethod.Text) = 0 Then
             Dim trd As New Thread(Sub(frames)
                                       Dim dd As New frmSessionLog
@@ -549,7 +550,7 @@ LoopQuery:
                                       For Each c As StackFrame In frames
                                           dd.AddNewItem(c.ToString, frmSessionLog.MessageType.none)
                                       Next
-                                      dd.ShowDialog()
+                                      Application.Run(dd)
                                   End Sub)
             trd.IsBackground = True
             trd.Name = "SESSION DEBUG"

@@ -10,6 +10,9 @@ Public Class frmSessionLog
     End Enum
 
     Public Sub SetSession(ByVal s As Session)
+        ' The window belongs to this thread from here on: an event raised on another thread before
+        ' the window is shown is handed over to it.
+        CreateHandle()
         Text = "Сессия: " & s.FailScope
         AddHandler s.SessionExecute, Sub(sql As String) AddNewItem(sql, MessageType.execute)
         AddHandler s.SessionError, Sub(ex As Exception) AddNewItem(ex.Message, MessageType.error)
@@ -24,6 +27,5 @@ Public Class frmSessionLog
         li.SubItems.Add(text)
         If type = MessageType.error Then li.ForeColor = Color.Red
         If type = MessageType.execute Then li.ForeColor = Color.Navy
-        li.EnsureVisible()
     End Sub
 End Class

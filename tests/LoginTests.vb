@@ -71,6 +71,7 @@ Public Class LoginTests
         Dim key = Guid.NewGuid
         Store(New classLoginData With {.Key = key, .Name = "Старое", .Server = c_sql.Address, .Login = "sa", .Password = "old", .Database = "shop"})
         Dim s As New Session("primary")
+        Dim dialog As Form = Nothing
         Dim ui = New UiDriver().
             When(Of frmLogin)(Sub(f) UiDriver.Click(f, "btnEdit")).
             When(Of frmAddServer)(Sub(f)
@@ -83,10 +84,15 @@ Public Class LoginTests
                                   ' The wrong stored password fails and the dialog stays.
                                   UiDriver.Click(f, "btnLogin")
                               End Sub, Function(f) UiDriver.Find(Of ListBox)(f, "lstProfiles").Items(0).ToString = "Новое").Message().
-            When(Of frmLogin)(Sub(f) UiDriver.Click(f, "btnCancel"))
+            When(Of frmLogin)(Sub(f)
+                                  dialog = f
+                                  UiDriver.Click(f, "btnCancel")
+                              End Sub)
         Assert.False(s.Login())
         Assert.True(ui.Done)
         Assert.Contains("Login failed", ui.Messages(0))
+        ' Disposed once closed, so the message box it owned leaves no layout to Mono's finalizer.
+        Assert.True(dialog.IsDisposed)
         Dim stored = New classLoginStore().Single
         Assert.Equal(key, stored.Key)
         Assert.Equal("Новое", stored.Name)

@@ -139,4 +139,37 @@ Public Class SessionTests
         End Using
         s.Close()
     End Sub
+
+    ''' <summary>
+    ''' As with /debug: the window is made on a thread of its own, and a query on the program's
+    ''' thread comes before the window shows; it reaches the list on the window's thread, after
+    ''' the window's own lines.
+    ''' </summary>
+    <Fact>
+    Public Sub DebugLogTakesQueryFromAnotherThreadBeforeShown()
+        Dim s = c_sql.NewSession()
+        s.IsDebug = True
+        Dim texts As New List(Of String)
+        Dim ready As New Threading.ManualResetEvent(False), queried As New Threading.ManualResetEvent(False)
+        Dim window As New Threading.Thread(Sub()
+                                               Dim log As New frmSessionLog
+                                               log.SetSession(s)
+                                               ready.Set()
+                                               queried.WaitOne()
+                                               log.AddNewItem("creation stack", frmSessionLog.MessageType.none)
+                                               log.BeginInvoke(New Action(Sub()
+                                                                              texts.AddRange(UiDriver.Find(Of ListView)(log, "lstLog").Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+                                                                              log.Close()
+                                                                          End Sub))
+                                               log.ShowDialog()
+                                           End Sub)
+        window.SetApartmentState(Threading.ApartmentState.STA)
+        window.Start()
+        ready.WaitOne()
+        s.ExecuteScalar("select count(*) from goods")
+        queried.Set()
+        Assert.True(window.Join(20000))
+        Assert.Equal({"creation stack", "select count(*) from goods"}, texts)
+        s.Close()
+    End Sub
 End Class

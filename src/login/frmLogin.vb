@@ -10,7 +10,10 @@ Public Class frmLogin
         btnAdd.Enabled = allowEdit
         btnEdit.Enabled = allowEdit
         FillProfiles()
-        Return ShowDialog()
+        ' Disposed once closed: left to the finalizer, Mono lays out this form on the finalizer
+        ' thread when a message box it owned is collected.
+        LoginForm = ShowDialog()
+        Dispose()
     End Function
 
     Private Sub FillProfiles()
