@@ -543,6 +543,9 @@ LoopQuery:
         ' not block the constructor; it is not modal, since Mono's ShowDialog would disable the
         ' program's windows of every thread. The /nosessiondebug switch turns it off.
         If IsDebug And InStr(Command, "/nosessiondebug", CompareMethod.Text) = 0 Then
+            ' Mono hands every BackgroundWorker's completion to the thread that touched WinForms'
+            ' context first; that is to be this thread, not the log window's, which ends with it.
+            WindowsFormsSynchronizationContext.AutoInstall = True
             Dim trd As New Thread(Sub(frames)
                                       Dim dd As New frmSessionLog
                                       dd.SetSession(Me)

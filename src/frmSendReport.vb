@@ -108,6 +108,9 @@ Partial Public Class frmSendReport
         End If
         '-- Показать диалог
         Me.ShowDialog(UI.PrimaryWindow)
+        ' Disposed once closed: left to the finalizer, Mono lays out this form on the finalizer
+        ' thread when the message box it owned is collected.
+        Dispose()
     End Sub
 
 #End Region

@@ -141,34 +141,25 @@ Public Class SessionTests
     End Sub
 
     ''' <summary>
-    ''' As with /debug: the window is made on a thread of its own, and a query on the program's
-    ''' thread comes before the window shows; it reaches the list on the window's thread, after
-    ''' the window's own lines.
+    ''' As with /debug: the window belongs to the thread that made it, and a query on another thread
+    ''' comes before the window shows; it reaches the list on the window's thread, after the
+    ''' window's own lines.
     ''' </summary>
     <Fact>
     Public Sub DebugLogTakesQueryFromAnotherThreadBeforeShown()
         Dim s = c_sql.NewSession()
         s.IsDebug = True
         Dim texts As New List(Of String)
-        Dim ready As New Threading.ManualResetEvent(False), queried As New Threading.ManualResetEvent(False)
-        Dim window As New Threading.Thread(Sub()
-                                               Dim log As New frmSessionLog
-                                               log.SetSession(s)
-                                               ready.Set()
-                                               queried.WaitOne()
-                                               log.AddNewItem("creation stack", frmSessionLog.MessageType.none)
-                                               log.BeginInvoke(New Action(Sub()
-                                                                              texts.AddRange(UiDriver.Find(Of ListView)(log, "lstLog").Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
-                                                                              log.Close()
-                                                                          End Sub))
-                                               log.ShowDialog()
-                                           End Sub)
-        window.SetApartmentState(Threading.ApartmentState.STA)
-        window.Start()
-        ready.WaitOne()
-        s.ExecuteScalar("select count(*) from goods")
-        queried.Set()
-        Assert.True(window.Join(20000))
+        Using log As New frmSessionLog
+            log.SetSession(s)
+            Assert.True(Threading.Tasks.Task.Run(Sub() s.ExecuteScalar("select count(*) from goods")).Wait(10000))
+            log.AddNewItem("creation stack", frmSessionLog.MessageType.none)
+            log.BeginInvoke(New Action(Sub()
+                                           texts.AddRange(UiDriver.Find(Of ListView)(log, "lstLog").Items.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
+                                           log.Close()
+                                       End Sub))
+            log.ShowDialog()
+        End Using
         Assert.Equal({"creation stack", "select count(*) from goods"}, texts)
         s.Close()
     End Sub
