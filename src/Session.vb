@@ -549,6 +549,9 @@ LoopQuery:
             Dim trd As New Thread(Sub(frames)
                                       Dim dd As New frmSessionLog
                                       dd.SetSession(Me)
+                                      ' Mono aborts the background threads at exit, and one caught painting would report
+                                      ' it to the error handler: the window is closed on its own thread before that.
+                                      AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() If Not dd.IsDisposed Then dd.Invoke(New Action(AddressOf dd.Close))
                                       dd.AddNewItem(source.FullName, frmSessionLog.MessageType.none)
                                       For Each c As StackFrame In frames
                                           dd.AddNewItem(c.ToString, frmSessionLog.MessageType.none)
