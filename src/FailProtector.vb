@@ -53,7 +53,7 @@ Public Class FailProtector
 
         ''' <summary>
         ''' Tests run in order and the first success returns True; with no tests the result is
-        ''' False. A failed TCP connect moves on to the next test.
+        ''' False. A failed ping or TCP connect moves on to the next test.
         ''' </summary>
         Public Function CheckServer() As Boolean
             Dim pinger As New Ping
@@ -64,7 +64,6 @@ Public Class FailProtector
                             Return True
                         End If
                     Catch ex As Exception
-                        Return False
                     End Try
                 ElseIf test.Type = ServerTest.TestType.tcpconnection Then
                     Dim tc As TcpClient
@@ -77,6 +76,7 @@ Public Class FailProtector
                     Catch ex As Exception
                     End Try
 
+                    tc.Close()
                     tc = Nothing
                     GC.Collect()
                 End If
@@ -142,8 +142,8 @@ Public Class FailProtector
             Dim ip As String = ""
             If sv IsNot Nothing Then
 
-                ' The current server is kept only if it is a main server that answers; an
-                ' alternative one is always dropped so main servers get tried again.
+                ' The current server is kept if it is a main server that answers; an alternative
+                ' one is tested again only after the main servers, with the other alternatives.
                 If Not sv.IsAlternative Then
                     If sv.CheckServer Then
                         If i > 0 Then
@@ -151,11 +151,11 @@ Public Class FailProtector
                         End If
                         Return True
                     End If
+
+                    sv.Die()
+
+                    ip = sv.IP
                 End If
-
-                sv.Die()
-
-                ip = sv.IP
             End If
 
             'основные ip

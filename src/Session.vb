@@ -85,7 +85,7 @@ Public Class Session
     Private Sub timer_IDLE_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles timer_IDLE.Elapsed
         ' Checked once a second. The event fires once, then the timer stays stopped until
         ' TimeoutIDLE is set again.
-        If DateDiff(DateInterval.Second, c_lastquerydate, Now) = c_idle Then
+        If DateDiff(DateInterval.Second, c_lastquerydate, Now) >= c_idle Then
             timer_IDLE.Stop()
             RaiseEvent SessionIDLE()
         End If
@@ -126,8 +126,8 @@ Public Class Session
 
 #Region "CloseAndCopy"
     Public Sub AuthorizeReport(ByVal ro As Reporting.frmReport.ReportSettings)
-        If c_LoginData Is Nothing Then MsgBox("Нет данных для авторизации")
-        If ro Is Nothing Then MsgBox("Нет данных от отчета для авторизации")
+        If c_LoginData Is Nothing Then MsgBox("Нет данных для авторизации") : Exit Sub
+        If ro Is Nothing Then MsgBox("Нет данных от отчета для авторизации") : Exit Sub
 
         With ro
             .Server = c_LoginData.Server
@@ -142,7 +142,7 @@ Public Class Session
             timer_IDLE = Nothing
         End If
         c_LoginData = Nothing
-        c_connection.Close()
+        If c_connection IsNot Nothing Then c_connection.Close()
         c_connection = Nothing
 
 
@@ -197,7 +197,7 @@ Public Class Session
         Dim switch As Boolean = c_LoginData IsNot Nothing
         c_LoginStore = New login.classLoginStore
         With New login.frmLogin
-            If .LoginForm(Me, Not c_LoginStore.ReadOnly) = Windows.Forms.DialogResult.OK Then
+            If .LoginForm(Me, AllowEditConnections AndAlso Not c_LoginStore.ReadOnly) = Windows.Forms.DialogResult.OK Then
                 If switch Then RaiseEvent UserSwitch()
                 Return True
             Else
@@ -221,13 +221,15 @@ Public Class Session
 
     Public Property Connection As SqlConnection
         Get
-            ' When the connection is not open, this reopens with the same connection string, so
-            ' the object returned may differ from the previous one.
+            ' When the connection is not open, this reopens with the login's connection string (an
+            ' opened connection's own string has lost the password), so the object returned may
+            ' differ from the previous one.
             If c_connection.State = ConnectionState.Open Then
                 Return c_connection
             Else
                 c_connection.Close()
-                c_connection = New SqlConnection(c_connection.ConnectionString)
+                c_connection = New SqlConnection(If(c_LoginData Is Nothing, c_connection.ConnectionString,
+                    CreateConnectionString(c_LoginData.Server, c_LoginData.Login, c_LoginData.Password, c_LoginData.Database)))
                 c_connection.Open()
                 Return c_connection
             End If
@@ -330,7 +332,7 @@ LoopQuery:
             RaiseEvent SessionError(ex)
             ' There is no retry count here; the loop repeats for as long as each failure ends in a
             ' successful reconnect.
-            If ParceException(ex) Then GoTo LoopQuery Else resl = -1
+            If ParceLocked(ex) Then GoTo LoopQuery Else resl = -1
         End Try
         Unlock()
         Return resl
@@ -359,7 +361,7 @@ LoopQurey:
             resl = New SessionReader(Me, cmd.ExecuteReader())
         Catch ex As Exception
             RaiseEvent SessionError(ex)
-            If ParceException(ex) Then GoTo LoopQurey Else Unlock()
+            If ParceLocked(ex) Then GoTo LoopQurey Else Unlock()
         End Try
         Return resl
 
@@ -425,7 +427,7 @@ LoopQurey:
         Catch ex As Exception
             RaiseEvent SessionError(ex)
             If reexec Then
-                If ParceException(ex) Then
+                If ParceLocked(ex) Then
                     reexec = False
                     GoTo LoopQurey
                 End If
@@ -449,7 +451,8 @@ LoopQurey:
         SwitchQuerys(SQL)
         If IsDebug Then RaiseEvent SessionExecute(c_LastQuery)
         Dim resl As Object
-
+        ' Under the lock like Execute, so no other thread's command shares the connection.
+        Lock()
 LoopQuery:
         Try
             Dim cmd As New SqlCommand(SQL, If(Connection Is Nothing, c_connection, Connection)) With {.CommandTimeout = 300}
@@ -459,9 +462,10 @@ LoopQuery:
             resl = cmd.ExecuteScalar
         Catch ex As Exception
             RaiseEvent SessionError(ex)
-            If ParceException(ex) Then GoTo LoopQuery
+            If ParceLocked(ex) Then GoTo LoopQuery
             resl = Nothing
         End Try
+        Unlock()
         Return resl
 
     End Function
@@ -470,6 +474,19 @@ LoopQuery:
     ''' query again; False means give up. The exception is always kept in c_LastError first. A
     ''' SqlException wrapped in another SqlException is unwrapped so the inner number is tested.
     ''' </summary>
+    ''' <summary>
+    ''' ParceException for a method that holds the lock: the lock is released when no reconnect is
+    ''' possible and ReconnectDatabase throws.
+    ''' </summary>
+    Private Function ParceLocked(ByVal ex As Exception) As Boolean
+        Try
+            Return ParceException(ex)
+        Catch
+            Unlock()
+            Throw
+        End Try
+    End Function
+
     Private Function ParceException(ByVal ex As Exception) As Boolean
         Diagnostics.Debug.Print("session: connection error: " + ex.ToString)
         c_LastError = ex

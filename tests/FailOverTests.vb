@@ -68,8 +68,16 @@ Public Class FailOverTests
         main.Stop()
         Assert.True(PubliFailProtectorEvents.OnSessionServerRequest(s))
         Assert.Equal("C", s.CurrentLogin.Server)
-        ' An alternative server is left for a main one as soon as one answers again.
+        ' While no main server answers, the alternative one in use is tested again and kept.
+        Dim failed = Sub(x As Session, attempt As Integer) main = Listen(portB)
+        AddHandler PubliFailProtectorEvents.SessionTotalConnectionFail, failed
+        Assert.True(PubliFailProtectorEvents.OnSessionServerRequest(s))
+        RemoveHandler PubliFailProtectorEvents.SessionTotalConnectionFail, failed
+        Assert.Equal("C", s.CurrentLogin.Server)
+        main.Stop()
+        ' An alternative server is left for a main one as soon as one answers again and its 30-second mark is over.
         main = Listen(portB)
+        fp.Servers(2).UnDie()
         Assert.True(PubliFailProtectorEvents.OnSessionServerRequest(s))
         Assert.Equal("B", s.CurrentLogin.Server)
         Assert.Equal("A", other.CurrentLogin.Server)

@@ -34,6 +34,20 @@ Public Class SessionTests
         Assert.Equal(18456, DirectCast(s.LastException, SqlClient.SqlException).Number)
         Assert.False(s.Login(c_sql.Address, SqlStandIn.Login, SqlStandIn.Password, "nosuchdb"))
         Assert.Equal(4060, DirectCast(s.LastException, SqlClient.SqlException).Number)
+        s.Close()
+        ' Before any login a report gets the message alone.
+        Dim ui = New UiDriver().Message()
+        Call New Session().AuthorizeReport(New Reporting.frmReport.ReportSettings)
+        Assert.Equal({"Нет данных для авторизации"}, ui.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionOnlySessionThatCannotReconnectFreesTheLock()
+        Dim s As New Session
+        s.Login(New SqlClient.SqlConnection("Data Source=" & c_sql.Address))
+        Assert.ThrowsAny(Of Exception)(Function() s.Execute("select 1"))
+        Dim other = Threading.Tasks.Task.Run(Function() s.Execute("select 1"))
+        Assert.Throws(Of AggregateException)(Sub() other.Wait(10000))
     End Sub
 
     <Fact>
@@ -81,8 +95,10 @@ Public Class SessionTests
         Assert.True(r.Read)
         Assert.Equal(1, CInt(r("id")))
         Dim other = Threading.Tasks.Task.Run(Function() s.Execute("update goods set price = price where id = 1"))
-        Assert.False(other.Wait(500))
+        Dim scalar = Threading.Tasks.Task.Run(Function() s.ExecuteScalar("select count(*) from goods"))
+        Assert.False(other.Wait(500) OrElse scalar.Wait(0))
         r.Close()
+        Assert.Equal(2, CInt(scalar.Result))
         Assert.True(r.IsClosed)
         Assert.True(other.Wait(10000))
         s.Close()
@@ -119,6 +135,8 @@ Public Class SessionTests
         s.Connection.Close()
         Assert.Equal(2, CInt(s.ExecuteScalar("select count(*) from goods where id <= 2")))
         Assert.Equal(1, s.Execute("update goods set price = price where id = 1"))
+        s.Connection.Close()
+        Assert.Equal(ConnectionState.Open, s.Connection.State)
         s.Close()
     End Sub
 

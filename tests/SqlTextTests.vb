@@ -39,12 +39,16 @@ Public Class SqlTextTests
         Assert.Equal("SET Name='O''Neil', Qty=1, Made=getdate(), Guid=NULL", c.UpdateData())
         Assert.Equal("@Name='O''Neil', @Qty=1, @Made=getdate(), @Guid=NULL", c.GetSPParameters())
         Assert.Equal(4, c.Count)
+        Assert.Equal("Qty", c(2).Name)
+        Assert.Equal(True, c("Qty").Value)
     End Sub
 
     <Fact>
     Public Sub SqlLikeValues()
         Assert.Equal("NULL", SQL.classSQLCollection.GetSQLLikeValue(Nothing))
         Assert.Equal("dbo.fn()", SQL.classSQLCollection.GetSQLLikeValue("dbo.fn()"))
+        Assert.Equal("'dbo.ru не отвечает'", SQL.classSQLCollection.GetSQLLikeValue("dbo.ru не отвечает"))
+        Assert.Equal("'20261216 11:05:03'", SQL.classSQLCollection.GetSQLLikeValue(New Date(2026, 12, 16, 11, 5, 3)))
         Assert.Equal("-3", SQL.classSQLCollection.GetSQLLikeValue(-3L))
         Assert.Equal("'01:02:03'", SQL.classSQLCollection.GetSQLLikeValue(New TimeSpan(1, 2, 3)))
     End Sub

@@ -8,7 +8,7 @@ Namespace SQL
         End Get
     End Property
 
-    Default Public ReadOnly Property Item(ByVal Index) As Integer
+    Default Public ReadOnly Property Item(ByVal Index) As classSQLCollectionItem
         Get
             Return c_Coll.Item(Index)
         End Get
@@ -115,7 +115,8 @@ Namespace SQL
         If data Is Nothing Then
             Return "NULL"
         End If
-        If data.ToString.StartsWith("dbo.") Then
+        ' Only a bare function call such as dbo.fn() goes in as it is; other text is quoted below.
+        If Text.RegularExpressions.Regex.IsMatch(data.ToString, "^dbo\.\w+\(\)$") Then
             Return data
         End If
         Select Case data.GetType.Name
@@ -133,7 +134,7 @@ Namespace SQL
                 If data = Nothing Then
                     Return "NULL"
                 Else
-                    Return "'" & data & "'"
+                    Return "'" & CDate(data).ToString("yyyyMMdd HH:mm:ss") & "'"
                 End If
             Case "Boolean"
                 Return IIf(CBool(data), 1, 0)
