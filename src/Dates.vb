@@ -9,8 +9,9 @@ Public Module Dates
         Dim y As Integer = days \ 365
         If y > 0 Then
             Dim yt As String = ""
-            ' The word form is picked from the last digit of y alone.
-            Select Case Mid(CStr(y), Len(CStr(y)))
+            ' The word form is picked from the last digit of y, except that 11 to 14 (as in 111 to
+            ' 114) take "лет".
+            Select Case If((y Mod 100) \ 10 = 1, "", Mid(CStr(y), Len(CStr(y))))
                 Case "1"
                     yt = " год"
                 Case "2", "3", "4"

@@ -9,12 +9,12 @@ Public Module Excel
     Public Function IsExcell97(FileName As String) As Boolean
         ' The file must be at least 1024 bytes long; otherwise the seek lands before the start and
         ' throws. Only the last 1024 bytes are read.
-        Dim file As FileStream = New FileStream(FileName, FileMode.Open, FileAccess.Read)
-        Dim Len As Long = New FileInfo(FileName).Length
-        file.Seek(Len - 1024, SeekOrigin.Begin)
         Dim Buff(1023) As Byte
-        file.Read(Buff, 0, 1024)
-        file.Close()
+        Using file As FileStream = New FileStream(FileName, FileMode.Open, FileAccess.Read)
+            Dim Len As Long = New FileInfo(FileName).Length
+            file.Seek(Len - 1024, SeekOrigin.Begin)
+            file.Read(Buff, 0, 1024)
+        End Using
         Return soldaro.services.IsExcell97(Buff)
     End Function
 
@@ -42,10 +42,11 @@ Public Module Excel
     ''' Упаковывает xls в xlsx
     ''' </summary>
     Public Function ConvertToXlsx(ByVal file As String, ByVal destination As String) As Boolean
+        Dim excelApp As Object = Nothing
         Try
             ' This is late-bound COM, so Excel must be installed. Every Excel error is caught
-            ' below and turned into False.
-            Dim excelApp As Object = CreateObject("Excel.Application")
+            ' below and turned into False, and the Excel started here is quit.
+            excelApp = CreateObject("Excel.Application")
             Dim objBooks As Object
             objBooks = excelApp.Workbooks
             Dim objBook As Object
@@ -67,6 +68,7 @@ Public Module Excel
 
             Return True
         Catch ex As Exception
+            If excelApp IsNot Nothing Then excelApp.Quit()
             RaiseDebugger(ex)
             Return False
         End Try
@@ -87,8 +89,9 @@ Public Module Excel
                 ' With an empty DestFile the source file is overwritten in place.
                 Dim savedFile As String = IIf(DestFile = "", FileName, DestFile)
 
+                Dim excelApp As Object = Nothing
                 Try
-                    Dim excelApp As Object = CreateObject("Excel.Application")
+                    excelApp = CreateObject("Excel.Application")
                     Dim objBooks As Object = excelApp.Workbooks
                     Dim objBook As Object = objBooks.Open(FileName)
 
@@ -105,6 +108,7 @@ Public Module Excel
                     End If
                     Return True
                 Catch ex As Exception
+                    If excelApp IsNot Nothing Then excelApp.Quit()
                     RaiseDebugger(ex)
                     Return False
                 End Try

@@ -13,6 +13,7 @@ Public Module Images
         Dim graphicsHandle = Graphics.FromImage(resultImage)
         graphicsHandle.InterpolationMode = Drawing2D.InterpolationMode.HighQualityBicubic
         graphicsHandle.DrawImage(img, 0, 0, fNewWidth, fNewHeight)
+        graphicsHandle.Dispose()
 
 
         Return resultImage

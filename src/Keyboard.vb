@@ -19,11 +19,11 @@ Public Module Keyboard
         Dim i As Integer = 0
         For Each bt As Byte In arr
             ' The search ignores case and checks Latin first, so keys at the same place in both
-            ' strings stay unchanged. Upper case is kept by taking the upper-cased target. This
-            ' converts in both directions.
+            ' strings stay unchanged. Upper case (a letter with a lower-case form) is kept by taking
+            ' the upper-cased target. This converts in both directions.
             Dim ns As Integer = InStr(c_english, Chr(bt), CompareMethod.Text)
             If ns > 0 Then
-                If Chr(bt) = UCase(Chr(bt)) Then
+                If Chr(bt) <> LCase(Chr(bt)) Then
                     arr(i) = Asc(Mid(UCase(c_russian), ns, 1))
                 Else
                     arr(i) = Asc(Mid(c_russian, ns, 1))

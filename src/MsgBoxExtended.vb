@@ -42,6 +42,8 @@ Public Module MsgBoxExtended
             .Label2.MaximumSize = New Size(.Panel1.Width, 200)
             .vars.Top = .Label2.Top + .Label2.Height
             If Title <> "" And Title <> Nothing Then
+                .Text = Title
+            Else
                 .Text = Application.ProductName
             End If
             If Not Image Is Nothing Then
@@ -49,7 +51,8 @@ Public Module MsgBoxExtended
             End If
         End With
         frm.ResumeLayout(True)
-        Return frm.GetRes
+        MsgBoxEx = frm.GetRes
+        frm.Dispose()
     End Function
 
 End Module

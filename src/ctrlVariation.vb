@@ -88,7 +88,9 @@ Public Class ctrlVariation
         Dim stringFormat As StringFormat = New StringFormat()
         stringFormat.Trimming = StringTrimming.EllipsisWord
         With e.Graphics
-            .DrawImage(My.Resources.arrow, 6, 8)
+            Using arrow As Image = My.Resources.arrow
+                .DrawImage(arrow, 6, 8)
+            End Using
             .DrawString(c_Title, mainFont, Brushes.Black, New Rectangle(24, 8, Me.Width - 26, mrectTitle.Height), stringFormat)
             .DrawString(c_Desc, descFont, Brushes.DimGray, New RectangleF(25, 12 + mrectTitle.Height, Me.Width - 26, mrectDesc.Height), stringFormat)
         End With
@@ -96,6 +98,9 @@ Public Class ctrlVariation
         ' description + 7 bottom. A title of 14 and a description of 12 give 8+4+14+12+7 = 45.
         ' MeasureString wraps at Width-26 and caps each block at 100.
         Me.Height = 8 + IIf(c_Desc = "", 0, 4) + mrectTitle.Height + mrectDesc.Height + 7
+        mainFont.Dispose()
+        descFont.Dispose()
+        stringFormat.Dispose()
         c_BlockUpdate = False
     End Sub
     Private Sub ctrlVariation_Resize(sender As Object, e As System.EventArgs) Handles Me.Resize

@@ -25,6 +25,7 @@ Module mdlBaloon
             .DrawArc(p, f.Width - r - 1, 0, r, r, 0, -90)
             .DrawArc(p, f.Width - r - 1, f.Height - r - 1, r, r, 0, 90)
             .DrawArc(p, 0, f.Height - r - 1, r, r, 90, 90)
+            hBrush.Dispose()
         End With
     End Sub
 #End Region

@@ -44,9 +44,10 @@ Public Class DesktopTests
 
     <Fact>
     Public Sub ChoiceDialogReturnsTheClickedRow()
-        Dim rows As Integer = 0
+        Dim rows As Integer = 0, caption = ""
         Dim ui = New UiDriver().When(Of MsgBoxExUI.frmMsgBoxEx)(
             Sub(f)
+                caption = f.Text
                 Dim vars = UiDriver.AllControls(f).OfType(Of ctrlVariation).ToList
                 rows = vars.Count
                 Dim first = vars.Single(Function(v) v.ID = 1)
@@ -55,10 +56,11 @@ Public Class DesktopTests
                 GetType(Control).GetMethod("OnMouseClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
                     Invoke(vars.Single(Function(v) v.ID = 3), {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
             End Sub)
-        Dim answer = MsgBoxExtended.MsgBoxEx("Документ изменён", "Что сделать?", Nothing, "",
+        Dim answer = MsgBoxExtended.MsgBoxEx("Документ изменён", "Что сделать?", Nothing, "Документ",
                                             "Сохранить" & vbCrLf & "Записать" & vbCrLf & "на диск", New String() {"Не сохранять", "Отмена"})
         Assert.True(ui.Done, String.Join(vbLf, ui.Errors))
         Assert.Equal(3, rows)
+        Assert.Equal("Документ", caption)
         Assert.Equal(3, CInt(answer))
     End Sub
 

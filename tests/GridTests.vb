@@ -43,6 +43,9 @@ Public Class GridTests
             Dim summary = DirectCast(grid.FixedFooterRows(0), CellRow)
             grid.Select(grid.DataRows(0), False)
             grid.Select(grid.DataRows(2), True)
+            ' The row changes on the grid's thread only, once it takes its messages.
+            Threading.Thread.Sleep(700)
+            Assert.False(summary.Visible)
             Wait(700)
             Assert.True(summary.Visible)
             Assert.Equal(180.75, summary.Cells("price").Value)
@@ -59,7 +62,7 @@ Public Class GridTests
         Using host As New Form
             Dim grid = Goods(host)
             Dim handler As New XceedEx.GridDragHandler With {.AllowEffects = DragDropEffects.Copy}
-            Dim dragged As New List(Of Object)
+            Dim dragged As New List(Of Object), veto = False, keys = 0
             ' Mono's drag keeps its own message loop until a button is released or Escape is pressed:
             ' no mouse is pressed here, so an Escape is queued for it.
             Dim winforms = GetType(Control).Assembly, msg = winforms.GetType("System.Windows.Forms.Msg")
@@ -67,6 +70,7 @@ Public Class GridTests
                                                                                      Nothing, {GetType(IntPtr), msg, GetType(IntPtr), GetType(IntPtr)}, Nothing)
             AddHandler handler.StartDrag, Sub(ByRef e As XceedEx.GridDragHandler.DragData)
                                               dragged.AddRange(DirectCast(e.data, Collection).Cast(Of Object))
+                                              e.cancel = veto
                                               post.Invoke(Nothing, {grid.Handle, [Enum].ToObject(msg, &H100), New IntPtr(27), IntPtr.Zero})
                                           End Sub
             For Each r As DataRow In grid.DataRows
@@ -82,6 +86,13 @@ Public Class GridTests
             Assert.Empty(dragged)
             mouse("OnMouseMove", 49)
             Assert.Equal({"Чай", "Сахар"}, dragged)
+            ' A handler's cancel stops the drag, so its loop takes no Escape and the grid gets it.
+            AddHandler grid.KeyDown, Sub() keys += 1
+            veto = True
+            mouse("OnMouseDown", 45)
+            mouse("OnMouseMove", 49)
+            Application.DoEvents()
+            Assert.Equal(1, keys)
         End Using
     End Sub
 End Class

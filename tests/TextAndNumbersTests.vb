@@ -51,6 +51,7 @@ Public Class TextAndNumbersTests
         Assert.Equal("ghbdtn", Keyboard.ConvertToRUS("привет"))
         Assert.Equal("Привет", Keyboard.ConvertToRUS("Ghbdtn"))
         Assert.Equal("123 №", Keyboard.ConvertToRUS("123 #"))
+        Assert.Equal("хъжэбю", Keyboard.ConvertToRUS("[];',."))
     End Sub
 
     <Fact>
@@ -83,6 +84,8 @@ Public Class TextAndNumbersTests
         ' Articul mode wants every word whole; numbers in string mode too.
         Assert.Equal(0.0F, fl.Compare("ромаш", "ООО Ромашка", FuzzyLogic.Logica.CompareDestination.cmpArticul))
         Assert.Equal(0.5F, New FuzzyLogic.Logica().Compare("болт 12", "болт 10", FuzzyLogic.Logica.CompareDestination.cmpString))
+        ' The empty word after a trailing space matches nothing.
+        Assert.Equal(0.0F, New FuzzyLogic.Logica().Compare("болт ", "винт", FuzzyLogic.Logica.CompareDestination.cmpString))
     End Sub
 
     <Fact>

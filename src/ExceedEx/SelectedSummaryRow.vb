@@ -20,6 +20,8 @@ Public Class SelectedSummaryRow
         MyBase.MinHeight = 21
         MyBase.VerticalAlignment = VerticalAlignment.Center
         c_Grid = grid
+        ' The timer's ticks come on the grid's thread, where the row may be changed.
+        c_selectionhandler.SynchronizingObject = grid
         c_Grid.FixedFooterRows.Insert(0, Me)
         c_Fields = Split(fields, ",")
         For Each c As ValueCell In MyBase.Cells

@@ -316,7 +316,8 @@ Module fl
         Else
             For p = 1 To Len(s1) - seq + 1
                 smp = Mid(s1, p, seq)
-                If InStr(s2, smp) Then c = c + 1
+                ' An empty word has an empty window, which is found nowhere.
+                If smp <> "" AndAlso InStr(s2, smp) > 0 Then c = c + 1
             Next p
             If c = 0 Then
                 SimpleCompre = 0

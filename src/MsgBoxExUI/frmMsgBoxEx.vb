@@ -3,10 +3,11 @@ Public Class frmMsgBoxEx
 
     Private c_CanClose As Boolean = False
     ''' <summary>
-    ''' Closing is cancelled until Clicked sets c_CanClose. The form has no control box.
+    ''' Closing is cancelled until Clicked sets c_CanClose, unless there is no row to click or
+    ''' Windows shuts down. The form has no control box.
     ''' </summary>
     Private Sub frmMsgBoxEx_FormClosing(sender As Object, e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
-        e.Cancel = Not c_CanClose
+        e.Cancel = Not c_CanClose AndAlso vars.Controls.Count > 0 AndAlso e.CloseReason <> CloseReason.WindowsShutDown
     End Sub
     Private selID As Integer = 0
     Private Sub frmMsgBoxEx_Load(sender As Object, e As System.EventArgs) Handles MyBase.Load

@@ -52,7 +52,7 @@ Public Class GridDragHandler
             dd.data = c_dragdata
             dd.sourcecell = sender
             RaiseEvent StartDrag(dd)
-            DirectCast(sender, Xceed.Grid.VisualGridElement).DoDragDrop(dd, c_allowedeffects)
+            If Not dd.cancel Then DirectCast(sender, Xceed.Grid.VisualGridElement).DoDragDrop(dd, c_allowedeffects)
         End If
     End Sub
 

@@ -105,7 +105,8 @@ Public Class frmAddServer
         Dim cpProc As System.Diagnostics.Process = System.Diagnostics.Process.GetCurrentProcess()
         Dim cpWin As New NativeWindow()
         cpWin.AssignHandle(cpProc.MainWindowHandle)
-        Return ShowDialog(frmOwner)
+        AddConnection = ShowDialog(frmOwner)
+        cpWin.ReleaseHandle()
     End Function
     Public Sub Main()
         Dim dTable As DataTable
