@@ -470,11 +470,6 @@ LoopQuery:
 
     End Function
     ''' <summary>
-    ''' Returns True only when a fresh connection was opened, which tells the caller to run the
-    ''' query again; False means give up. The exception is always kept in c_LastError first. A
-    ''' SqlException wrapped in another SqlException is unwrapped so the inner number is tested.
-    ''' </summary>
-    ''' <summary>
     ''' ParceException for a method that holds the lock: the lock is released when no reconnect is
     ''' possible and ReconnectDatabase throws.
     ''' </summary>
@@ -487,6 +482,11 @@ LoopQuery:
         End Try
     End Function
 
+    ''' <summary>
+    ''' Returns True only when a fresh connection was opened, which tells the caller to run the
+    ''' query again; False means give up. The exception is always kept in c_LastError first. A
+    ''' SqlException wrapped in another SqlException is unwrapped so the inner number is tested.
+    ''' </summary>
     Private Function ParceException(ByVal ex As Exception) As Boolean
         Diagnostics.Debug.Print("session: connection error: " + ex.ToString)
         c_LastError = ex
