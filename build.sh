@@ -43,7 +43,7 @@ build() {
 # The SQL Server stand-in on localhost,14330 (login sa, password Secret1!) with a ready "tasks" database.
 sqlserver() {
   exec mono stubs/SqlServer/bin/Debug/net48/SqlServerStandIn.exe 14330 "$CERTS/data" sa 'Secret1!' "$SQLSTANDIN_PFX" \
-    "tasks=src/Sql/tasks.sql,stubs/SqlServer/demo.sql"
+    "tasks=src/SQL/tasks.sql,stubs/SqlServer/demo.sql"
 }
 
 # A real SMTP server (Debian's python3-aiosmtpd) on 127.0.0.1:2525; each message it receives is a

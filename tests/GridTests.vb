@@ -39,7 +39,7 @@ Public Class GridTests
     Public Sub SummaryRowSumsTheSelectedRows()
         Using host As New Form
             Dim grid = Goods(host)
-            ExceedEx.SelectedSummaryRow.AddRow(grid, "price")
+            XceedEx.SelectedSummaryRow.AddRow(grid, "price")
             Dim summary = DirectCast(grid.FixedFooterRows(0), CellRow)
             grid.Select(grid.DataRows(0), False)
             grid.Select(grid.DataRows(2), True)

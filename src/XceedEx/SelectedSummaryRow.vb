@@ -2,7 +2,7 @@ Imports Xceed.Grid
 Imports Xceed.Grid.Collections
 Imports System.Windows.Forms
 
-Namespace ExceedEx
+Namespace XceedEx
 Public Class SelectedSummaryRow
     Inherits ValueRow
 
