@@ -107,10 +107,10 @@ Public Class ContragentChecker
         xd.XmlResolver = Nothing
         xd.LoadXml("<data />")
         For Each itm In c_items
-            Dim xliem = xd.CreateElement("item")
-            xliem.SetAttribute("inn", itm.INN)
-            xliem.SetAttribute("kpp", itm.KPP)
-            xd.Item("data").AppendChild(xliem)
+            Dim xitem = xd.CreateElement("item")
+            xitem.SetAttribute("inn", itm.INN)
+            xitem.SetAttribute("kpp", itm.KPP)
+            xd.Item("data").AppendChild(xitem)
         Next
         Dim wclient As New WebClient
         Dim data = xd.OuterXml
@@ -122,18 +122,18 @@ Public Class ContragentChecker
         ' The raw reply is already in LastAnswer, so it stays readable even if parsing or matching
         ' below throws.
         xd.LoadXml(c_last)
-        For Each xliem As XmlElement In xd.Item("data").ChildNodes
+        For Each xitem As XmlElement In xd.Item("data").ChildNodes
 
-            Dim itm = GetElement(xliem.GetAttribute("inn"), xliem.GetAttribute("kpp"))
+            Dim itm = GetElement(xitem.GetAttribute("inn"), xitem.GetAttribute("kpp"))
             ' One unmatched answer row aborts the whole check, and statuses set before it are
             ' kept.
             If itm Is Nothing Then Throw New Exception("Не найден элемент проверки")
-            If xliem.GetAttribute("st") = "?" Then
+            If xitem.GetAttribute("st") = "?" Then
                 itm.Status = 99
             Else
                 ' The attribute is converted from string to integer implicitly, so any non-numeric
                 ' value other than "?" throws.
-                itm.Status = xliem.GetAttribute("st")
+                itm.Status = xitem.GetAttribute("st")
             End If
         Next
         Return True

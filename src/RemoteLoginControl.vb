@@ -7,7 +7,7 @@ Public Class RemoteLoginControl
     Private c_Hovered As Boolean = False
     Private c_logindata As login.classLoginData
     Private c_index As Integer
-    Private c_resizeofset As Integer = 1
+    Private c_resizeoffset As Integer = 1
 
     Public Property LoginData As login.classLoginData
         Set(value As login.classLoginData)
@@ -44,14 +44,14 @@ Public Class RemoteLoginControl
     End Sub
 
     <DebuggerNonUserCode()>
-    Private Sub ctrlVariation_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
+    Private Sub RemoteLoginControl_Paint(sender As Object, e As PaintEventArgs) Handles MyBase.Paint
         ' While DrawBaloon runs, Resize events do not trigger another Refresh.
         c_BlockUpdate = True
         DrawBaloon(3, Me, e.Graphics, Pens.Gray, Color.WhiteSmoke)
         c_BlockUpdate = False
     End Sub
 
-    Private Sub ctrlVariation_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub RemoteLoginControl_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         If c_BlockUpdate Then Exit Sub
         Me.Refresh()
     End Sub
@@ -79,7 +79,7 @@ Public Class RemoteLoginControl
         If SystemInformation.TerminalServerSession Then
             If offset > 0 Then Me.Height = 78 Else Me.Height = 28
         Else
-            c_resizeofset = offset
+            c_resizeoffset = offset
             tmrResize.Start()
         End If
     End Sub
@@ -89,15 +89,15 @@ Public Class RemoteLoginControl
     ''' From 28, nine steps give 82.
     ''' </summary>
     Private Sub tmrResize_Tick(sender As Object, e As EventArgs) Handles tmrResize.Tick
-        If c_resizeofset > 0 Then
+        If c_resizeoffset > 0 Then
             If Me.Height < 78 Then
-                Me.Height += c_resizeofset
+                Me.Height += c_resizeoffset
             Else
                 tmrResize.Stop()
             End If
         Else
             If Me.Height > 28 Then
-                Me.Height += c_resizeofset
+                Me.Height += c_resizeoffset
             Else
                 tmrResize.Stop()
             End If

@@ -355,13 +355,13 @@ LoopQuery:
         SwitchQuerys(SQL)
         If IsDebug Then RaiseEvent SessionExecute(c_LastQuery)
         Lock()
-LoopQurey:
+LoopQuery:
         Try
             Dim cmd As New SqlCommand(SQL, If(Connection Is Nothing, c_connection, Connection)) With {.CommandTimeout = 300}
             resl = New SessionReader(Me, cmd.ExecuteReader())
         Catch ex As Exception
             RaiseEvent SessionError(ex)
-            If ParceLocked(ex) Then GoTo LoopQurey Else Unlock()
+            If ParceLocked(ex) Then GoTo LoopQuery Else Unlock()
         End Try
         Return resl
 
@@ -419,7 +419,7 @@ LoopQurey:
         Dim e As New ReaderArgs With {.SQL = sql}
         Dim cmd As SqlCommand
         Lock()
-LoopQurey:
+LoopQuery:
         cmd = New SqlCommand(sql, c_connection) With {.CommandTimeout = timeout}
         Try
             e.Reader = New SessionReader(Me, cmd.ExecuteReader())
@@ -429,7 +429,7 @@ LoopQurey:
             If reexec Then
                 If ParceLocked(ex) Then
                     reexec = False
-                    GoTo LoopQurey
+                    GoTo LoopQuery
                 End If
             End If
         End Try

@@ -8,8 +8,8 @@ Public Class classDebugger
     Sub New()
         ' Handlers stay attached for the application domain's lifetime, so every new instance adds
         ' another set and another dialog per error.
-        AddHandler Application.ThreadException, New ThreadExceptionEventHandler(AddressOf Me.ApplicationExeption)
-        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf DomainExeption
+        AddHandler Application.ThreadException, New ThreadExceptionEventHandler(AddressOf Me.ApplicationException)
+        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf DomainException
         AddHandler AppDomain.CurrentDomain.ResourceResolve, AddressOf Me.ResourceNotFound
         AddHandler AppDomain.CurrentDomain.TypeResolve, AddressOf Me.TypeNotFound
     End Sub
@@ -26,7 +26,7 @@ Public Class classDebugger
     End Function
 
     <DebuggerNonUserCode()> _
-    Private Sub ApplicationExeption(sender As Object, e As ThreadExceptionEventArgs)
+    Private Sub ApplicationException(sender As Object, e As ThreadExceptionEventArgs)
         UI.Invoke(Sub()
                       ' This is the assembly holding this class, not necessarily the program's
                       ' entry assembly.
@@ -37,7 +37,7 @@ Public Class classDebugger
     End Sub
 
     <DebuggerNonUserCode()> _
-    Private Sub DomainExeption(sender As Object, e As UnhandledExceptionEventArgs)
+    Private Sub DomainException(sender As Object, e As UnhandledExceptionEventArgs)
         UI.Invoke(Sub()
                       Dim asm As Reflection.Assembly = Reflection.Assembly.GetExecutingAssembly()
                       Dim dlg As New frmDebug

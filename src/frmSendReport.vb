@@ -28,8 +28,8 @@ Partial Public Class frmSendReport
 
 #Region " Public "
 
-    Public Sub Send(ByVal retportform As Reporting.frmReport)
-        c_rep = retportform
+    Public Sub Send(ByVal reportform As Reporting.frmReport)
+        c_rep = reportform
         Me.Text = "Отправить " & c_rep.Text
 
         'Fill Senders

@@ -10,7 +10,7 @@ Public Module mdlSQL
     ''' This differs from c_english only at the apostrophe place, so "э" maps to "э" and never to a
     ''' quote.
     ''' </summary>
-    Private ReadOnly c_russina_fix As String = "`1234567890-=~!@#$%^&*()_+qwertyuiop[]\asdfghjkl;эzxcvbnm,./"
+    Private ReadOnly c_russian_fix As String = "`1234567890-=~!@#$%^&*()_+qwertyuiop[]\asdfghjkl;эzxcvbnm,./"
 
     Private ReadOnly c_english As String = "`1234567890-=~!@#$%^&*()_+qwertyuiop[]\asdfghjkl;'zxcvbnm,./"
     Private ReadOnly c_english_fix As String = "ё1234567890-=Ё!""№;%:?*()_+йцукенгшщзхъ\фывапролджэячсмитьбю."
@@ -61,9 +61,9 @@ Public Module mdlSQL
                 ns = InStr(c_russian, Chr(bt), CompareMethod.Text)
                 If ns > 0 Then
                     If Chr(bt) = UCase(Chr(bt)) Then
-                        arr(i) = Asc(Mid(UCase(c_russina_fix), ns, 1))
+                        arr(i) = Asc(Mid(UCase(c_russian_fix), ns, 1))
                     Else
-                        arr(i) = Asc(Mid(c_russina_fix, ns, 1))
+                        arr(i) = Asc(Mid(c_russian_fix, ns, 1))
                     End If
                 Else
                     'ничего не сделано

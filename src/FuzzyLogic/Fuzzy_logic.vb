@@ -275,7 +275,7 @@ Module fl
                         If InStr(" " + item + " ", " " + src_p + " ") Then val = val + 1
                     Else
                         For Each item_p As String In l_item
-                            bst = Math.Max(bst, SimpleCompre(src_p, item_p))
+                            bst = Math.Max(bst, SimpleCompare(src_p, item_p))
                             ' A perfect word match cannot be beaten, so the search for this word
                             ' stops.
                             If bst>=1
@@ -299,7 +299,7 @@ Module fl
     ''' "molot", seq is 3 and the windows are mol, olo, lot, oto, tok. Three of them are found,
     ''' giving 3/5 = 0.6.
     ''' </summary>
-    Private Function SimpleCompre(s1 As String, s2 As String) As Single
+    Private Function SimpleCompare(s1 As String, s2 As String) As Single
         Dim p, c, q As Integer, s As Single
         Dim smp As String = ""
         ' The window is Len/5 rounded, at least 3 and at most Len(s1): 20 characters give 4, 12
@@ -320,9 +320,9 @@ Module fl
                 If smp <> "" AndAlso InStr(s2, smp) > 0 Then c = c + 1
             Next p
             If c = 0 Then
-                SimpleCompre = 0
+                SimpleCompare = 0
             Else
-                SimpleCompre = c / (Len(s1) - seq + 1)
+                SimpleCompare = c / (Len(s1) - seq + 1)
             End If
         End If
     End Function

@@ -43,19 +43,19 @@ Namespace SQL
     End Sub
 
     <DebuggerNonUserCode()> Public Function UpdateData() As String
-        Return GetUpadteData
+        Return GetUpdateData
     End Function
 
     <DebuggerNonUserCode()> Public Function InsertData() As String
         Return GetInsertData()
     End Function
 
-    <DebuggerNonUserCode()> Public Function InsertData(ByVal IsSeconfLine As Boolean) As String
-        Return GetInsertData(IsSeconfLine)
+    <DebuggerNonUserCode()> Public Function InsertData(ByVal IsSecondLine As Boolean) As String
+        Return GetInsertData(IsSecondLine)
     End Function
 
 #Region "Private Members"
-    Private ReadOnly Property GetUpadteData() As String
+    Private ReadOnly Property GetUpdateData() As String
         Get
             Dim TotalString As String = ""
             Dim Item As classSQLCollectionItem

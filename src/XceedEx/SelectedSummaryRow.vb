@@ -32,13 +32,13 @@ Public Class SelectedSummaryRow
 
 
         ' Handle Row Selection Change
-        AddHandler c_Grid.SelectedRowsChanged, AddressOf SelectedChaged
+        AddHandler c_Grid.SelectedRowsChanged, AddressOf SelectedChanged
     End Sub
 
     Private WithEvents c_selectionhandler As New Timers.Timer(300)
     Private c_lastchange As Date = Now
 
-    Private Sub SelectedChaged(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub SelectedChanged(ByVal sender As Object, ByVal e As System.EventArgs)
         c_lastchange = Now
         If Not c_selectionhandler.Enabled Then
             c_selectionhandler.Start()
