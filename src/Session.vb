@@ -308,7 +308,6 @@ Public Class Session
     Public Function Execute(ByVal SQL As String,
                             Optional ByVal IsLongTime As Boolean = False, Optional ByVal con As SqlConnection = Nothing) As Integer
         c_lastquerydate = Now
-        Dim t As Integer = 0 'Timeout
         c_LastError = Nothing
         c_LastQuery = SQL
         SwitchQuerys(SQL)
@@ -348,7 +347,6 @@ LoopQuery:
                                   Optional ByVal Connection As SqlConnection = Nothing) As SessionReader
 
         c_lastquerydate = Now
-        Dim t As Integer = 0 'Timeout
         c_LastError = Nothing
         Dim resl As SessionReader
         c_LastQuery = SQL
@@ -410,7 +408,6 @@ LoopQuery:
                              Optional ByVal timeout As Integer = 60)
         Dim reexec As Boolean = True
         c_lastquerydate = Now
-        Dim t As Integer = 0 'Timeout
         c_LastError = Nothing
 
         c_LastQuery = sql
@@ -445,7 +442,6 @@ LoopQuery:
                                   Optional ByVal Connection As SqlConnection = Nothing) As Object
 
         c_lastquerydate = Now
-        Dim t As Integer = 0 'Timeout
         c_LastError = Nothing
         c_LastQuery = SQL
         SwitchQuerys(SQL)

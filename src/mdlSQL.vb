@@ -72,9 +72,7 @@ Public Module mdlSQL
             i += 1
         Next
 
-        Dim ret = ClearSpecials(Encoding.Default.GetString(arr))
-
-        Return ret
+        Return ClearSpecials(Encoding.Default.GetString(arr))
     End Function
 
     ''' <summary>

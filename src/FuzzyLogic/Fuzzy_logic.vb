@@ -41,7 +41,6 @@ Public Class Logica
         Dim MaxCapability As Single = 0
         Dim Capability As Single = 0
         Dim src_v = c_Dictionary.Prepare(src)
-        Dim smax As String = ""
 
         Dim s As Integer = 0
         Dim strs As Collection = New Microsoft.VisualBasic.Collection()
@@ -260,7 +259,6 @@ Module fl
     ''' leading, trailing or doubled spaces also count in the divisor.
     ''' </summary>
     Public Function PhraseCompare(src As String, item As String, mode As Logica.CompareDestination) As Single
-        Dim b As Byte = 0
         Dim l_src() As String = Split(src, " ", -1, CompareMethod.Binary)
         Dim l_item() As String = Split(item, " ", -1, CompareMethod.Binary)
         Dim val As Single = 0

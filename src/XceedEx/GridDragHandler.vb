@@ -20,7 +20,7 @@ Public Class GridDragHandler
         If e.Button = MouseButtons.Left Then
             c_dragdata = New Collection
             For Each row As Xceed.Grid.DataRow In DirectCast(sender, Xceed.Grid.Cell).GridControl.SelectedRows
-                c_dragdata.Add(DirectCast(row, Xceed.Grid.GridElement).Tag)
+                c_dragdata.Add(row.Tag)
             Next
             c_point.X = e.X
             c_point.Y = e.Y
