@@ -15,14 +15,14 @@ Module Program
             Threading.Thread.Sleep(100)
         Loop
         If Not session.Login() Then Exit Sub
-        Dim tasks = session.ExecuteScalar("select count(*) from sys.databases")
-        If MsgBoxEx("Подключено: " & session.CurrentLogin.Server, "Баз данных на сервере: " & tasks, Nothing, "", "Закрыть", "Открыть отчёт") = 2 Then
+        Dim databases = session.ExecuteScalar("select count(*) from sys.databases")
+        If MsgBoxEx("Подключено: " & session.CurrentLogin.Server, "Баз данных на сервере: " & databases, Nothing, "", "Закрыть", "Открыть отчёт") = 2 Then
             Dim sender As New System.Xml.XmlDocument
             sender.LoadXml("<sender><smtp>127.0.0.1</smtp><smtpport>2525</smtpport><smtpssl>false</smtpssl><name>Демо</name>" &
                            "<address>demo@example.test</address><sign>Пример подписи</sign></sender>")
             MailSettings.DefaultSenders.Add(New MailSettings(sender.DocumentElement))
             Dim params As New ParamCollection
-            params.Add("Баз данных", tasks)
+            params.Add("Баз данных", databases)
             Dim report = Reporting.frmReport.OpenReport(session, ".\report.rpt", params)
             If report IsNot Nothing Then Application.Run(report)
         End If

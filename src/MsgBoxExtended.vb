@@ -21,7 +21,7 @@ Public Module MsgBoxExtended
     End Sub
 
     <DebuggerNonUserCode()> _
-    Public Function MsgBoxEx(ByVal Promt As String, ByVal Description As String, ByVal Image As Image, ByVal Title As String, ByVal ParamArray variations() As Object) As Object
+    Public Function MsgBoxEx(ByVal Prompt As String, ByVal Description As String, ByVal Image As Image, ByVal Title As String, ByVal ParamArray variations() As Object) As Object
         Dim frm As New soldaro.services.MsgBoxExUI.frmMsgBoxEx
         frm.SuspendLayout()
         ' Array arguments are flattened one level and each item is read as String.
@@ -35,7 +35,7 @@ Public Module MsgBoxExtended
             End If
         Next
         With frm
-            .Label1.Text = Promt
+            .Label1.Text = Prompt
             .Label2.Text = Description
             ' Caps the description height at 200 so the variants list placed right below it stays
             ' near the prompt.

@@ -35,7 +35,7 @@ Public Class Session
     Private c_LoginStore As login.classLoginStore
     Private c_LoginData As login.classLoginData
 
-    Private c_AutoRecconect As Boolean = True
+    Private c_AutoReconnect As Boolean = True
     Private c_Debug As Boolean = False
 
     Private c_LastError As Exception
