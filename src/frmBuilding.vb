@@ -18,12 +18,12 @@ Public Class frmBuilding
     ''' form: OK on success, Cancel if loading failed.
     ''' </summary>
     Public Sub LoadReportAsync(ByRef rd As Crystal.ReportDocument, rs As soldaro.services.Reporting.frmReport.ReportSettings)
-        Dim d_ As New frmBuilding.ActionData
-        With d_
+        Dim data As New frmBuilding.ActionData
+        With data
             .rep = rd
             .sett = rs
         End With
-        wrkDo.RunWorkerAsync(d_)
+        wrkDo.RunWorkerAsync(data)
         ShowDialog()
     End Sub
 
@@ -32,29 +32,29 @@ Public Class frmBuilding
     ''' e.Error.
     ''' </summary>
     Private Sub wrkDo_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles wrkDo.DoWork
-        Dim d_ As frmBuilding.ActionData = CType(e.Argument, frmBuilding.ActionData)
+        Dim data As frmBuilding.ActionData = CType(e.Argument, frmBuilding.ActionData)
         Dim mylogonInfo As New cshared.TableLogOnInfo
         With mylogonInfo.ConnectionInfo
             .AllowCustomConnection = True
             .Type = cshared.ConnectionInfoType.CRQE
-            .DatabaseName = d_.sett.Database
-            .Password = d_.sett.Password
-            .UserID = d_.sett.Username
-            .ServerName = d_.sett.Server
+            .DatabaseName = data.sett.Database
+            .Password = data.sett.Password
+            .UserID = data.sett.Username
+            .ServerName = data.sett.Server
         End With
-        With d_.rep
+        With data.rep
             ' Every ".\" is replaced, and BaseDirectory ends with a separator, so ".\rep\a.rpt"
             ' becomes "<app folder>\rep\a.rpt".
-            d_.sett.FileName = d_.sett.FileName.Replace(".\", System.AppDomain.CurrentDomain.BaseDirectory)
+            data.sett.FileName = data.sett.FileName.Replace(".\", System.AppDomain.CurrentDomain.BaseDirectory)
             Try
-                .Load(d_.sett.FileName, CrystalDecisions.Shared.OpenReportMethod.OpenReportByDefault)
+                .Load(data.sett.FileName, CrystalDecisions.Shared.OpenReportMethod.OpenReportByDefault)
             Catch ex As Exception
-                Throw New Exception(String.Format("Ошибка при загрузке печатной формы {0}: {1} Проверьте доступность файла печатной формы.", d_.sett.FileName, ex.Message), ex)
+                Throw New Exception(String.Format("Ошибка при загрузке печатной формы {0}: {1} Проверьте доступность файла печатной формы.", data.sett.FileName, ex.Message), ex)
             End Try
 
             ' Subreports carry their own tables, so logon info is applied to them separately as
             ' well.
-            .SetDatabaseLogon(d_.sett.Username, d_.sett.Password, d_.sett.Server, d_.sett.Database)
+            .SetDatabaseLogon(data.sett.Username, data.sett.Password, data.sett.Server, data.sett.Database)
             For Each t As Crystal.Table In .Database.Tables
                 t.ApplyLogOnInfo(mylogonInfo)
             Next
@@ -66,8 +66,8 @@ Public Class frmBuilding
         End With
 
         ' Parameters are set only after Load, on the loaded document.
-        For Each par As soldaro.services.Reporting.frmReport.ReportSettings.ReportParams In d_.sett.Params
-            d_.rep.SetParameterValue(par.Name, par.Value)
+        For Each par As soldaro.services.Reporting.frmReport.ReportSettings.ReportParams In data.sett.Params
+            data.rep.SetParameterValue(par.Name, par.Value)
         Next
     End Sub
 
