@@ -52,7 +52,8 @@ Public Module mdlSQL
         For Each bt As Byte In arr
             Dim ns As Integer = InStr(c_english, Chr(bt), CompareMethod.Text)
             If ns > 0 Then
-                If Chr(bt) = UCase(Chr(bt)) Then
+                ' Upper case only for a letter with a lower-case form, as in Keyboard.ConvertToRUS.
+                If Chr(bt) <> LCase(Chr(bt)) Then
                     arr(i) = Asc(Mid(UCase(c_english_fix), ns, 1))
                 Else
                     arr(i) = Asc(Mid(c_english_fix, ns, 1))

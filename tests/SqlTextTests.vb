@@ -6,6 +6,8 @@ Public Class SqlTextTests
         Assert.Equal("(Name like '%ghbdtn%' ESCAPE '\'  OR Name like '%привет%' ESCAPE '\')",
                      mdlSQL.GetSearchCondition("ghbdtn", "Name"))
         Assert.Equal("Code like '%123%' ESCAPE '\'", mdlSQL.GetSearchCondition("123", "Code"))
+        ' A punctuation key has no upper case: "[" is the lower-case "х".
+        Assert.Equal("(N like '%\[jhjij%' ESCAPE '\'  OR N like '%хорошо%' ESCAPE '\')", mdlSQL.GetSearchCondition("[jhjij", "N"))
     End Sub
 
     <Fact>
